@@ -1,6 +1,6 @@
 Imports VB = Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.Compatibility
-Module KEY_00
+Public Module KEY_00
 
     ' --------------------------------------------
     '  Public
@@ -480,7 +480,7 @@ Module KEY_00
         Dim Ctrl1 As Short
 
         For Count = 0 To UBound(ALLOWDb)
-            ALLOWDb(Count) = New String(CChar(Chr$(32)), 256)
+            ALLOWDb(Count) = New String(CChar(Chr(32)), 256)
         Next Count
 
         WindowsDir = GetWinDir(True) & "\"
@@ -531,7 +531,7 @@ Module KEY_00
 
                 If LetItRun Then
                     If ItemNum > -1 Then
-                        ALLOWDb(ItemNum) = New String(CChar(Chr$(32)), 256)
+                        ALLOWDb(ItemNum) = New String(CChar(Chr(32)), 256)
                     End If
                 Else
                     If ItemNum = -1 Then

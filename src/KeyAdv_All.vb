@@ -1,6 +1,6 @@
 Imports VB = Microsoft.VisualBasic
 Imports Microsoft.VisualBasic.Compatibility
-Module KeyAdv_All
+Public Module KeyAdv_All
 
     Public Structure cmbTIPOparamsType
         Dim Title As String
@@ -88,7 +88,7 @@ Module KeyAdv_All
         FileOpen(wHandleFile, KeyFileName, OpenMode.Binary, OpenAccess.Read)
 
         WLenFile = CInt(LOF(wHandleFile))
-        wFileInternal = New String(CChar(Chr$(32)), WLenFile)
+        wFileInternal = New String(CChar(Chr(32)), WLenFile)
 
         FileGet(wHandleFile, wFileInternal)
 
